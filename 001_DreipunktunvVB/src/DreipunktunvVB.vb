@@ -12,8 +12,8 @@ Public Class DreipunktunvVB
 
     ' Sollwert und Istwert (real gemessener Wert)
 
-    Private ReglerMotor As Mot = FishFaceTX.Mot.M0
-    Private LichtSensor As Unv = FishFaceTX.Unv.U3
+    Private ReglerMotor As Mot = FishFaceTX.Mot.M1
+    Private LichtSensor As Inp = FishFaceTX.Inp.I4
     Private LichtQuelle As Out = FishFaceTX.Out.O6
 
     Dim Sollwert As Integer
@@ -39,7 +39,7 @@ Public Class DreipunktunvVB
 
 
         ' Lampe einschalten
-        tx.SetLamp(LichtQuelle, Dir.POS)
+        tx.SetLamp(LichtQuelle, Dir.Left)
 
         ' Stabilisierung nach power-on
 
@@ -55,11 +55,11 @@ Public Class DreipunktunvVB
 
             ' A reading exactly on a limit counts as inside the band and stops the motor.
             If ActualValue < LimitLow Then
-                tx.SetMotor(ReglerMotor, Dir.NEG, 400)
+                tx.SetMotor(ReglerMotor, Dir.Right, 400)
             ElseIf ActualValue > LimitHigh Then
-                tx.SetMotor(ReglerMotor, Dir.POS, 400)
+                tx.SetMotor(ReglerMotor, Dir.Left, 400)
             Else
-                tx.SetMotor(ReglerMotor, Dir.OFF)
+                tx.SetMotor(ReglerMotor, Dir.Off)
             End If
 
             ' Regulierungsabstand

@@ -160,6 +160,16 @@ bool[,]		firstTime = new bool[9,12];
 /// nothing is watched, and WaitForMotors treats an all-zero set as finished.
 /// </summary>
 int[,]		zielListe = new int[9,4];
+/// <summary>
+/// Per device and motor, the target of the last counted start, kept for WaitForMotor until it has
+/// been collected; the counter thread does not clear it.
+/// </summary>
+int[,]		startListe = new int[9,4];
+/// <summary>
+/// Set by StartRobMotor for a motor driving Left: the counter thread also stops it when its end
+/// switch (input Ik for motor Mk) closes. The watch ends with the target.
+/// </summary>
+bool[,]		endListe = new bool[9,4];
 
 /// <summary>
 /// The constructor clears this and OpenController sets it again, so UI events are only pumped while
@@ -230,12 +240,12 @@ uint rc;
 	if (rc != FishFace.txOK) 
 		throw new FishFaceException("ControllerProblem.Open");
 
-    // Both tables are cleared so that inputs are configured again and no stale motor targets are
-    // watched after a reopen.
+    // The tables are cleared so that inputs are configured again and no stale motor targets are
+    // watched or collected after a reopen.
     for (int i = 0; i < 9; i++) 
         {
         for (int j = 0; j < 12; j++) firstTime[i, j] = false;
-        for (int j = 0; j < 4; j++) zielListe[i, j] = 0;
+        for (int j = 0; j < 4; j++) { zielListe[i, j] = 0; startListe[i, j] = 0; }
         }
 
 	FNotHalt = false;
@@ -259,7 +269,7 @@ uint rc;
 private void CounterLoop()
 {
 int curVal, trgVal;
-short cValue = 0;
+short cValue = 0, iValue;
 bool overrun = false;
 
 	while (FOpen && !FNotHalt && GetAsyncKeyState(FishFace.ESCAPE) == 0)
@@ -272,12 +282,15 @@ bool overrun = false;
 	    	    if (trgVal > 0) 
 	    		    {
                 	GetInCounterValue(ftHandle, dev, m, ref cValue, ref overrun);
+                	iValue = 0;
+                	if (endListe[dev, m]) GetInIOValue(ftHandle, dev, m, ref iValue, ref overrun);
                     // Because the comparison is >=, overshooting between polls still stops the
-                    // motor.
-                    if (cValue >= trgVal) 
+                    // motor. A closed end switch stops a watched motor too.
+                    if (cValue >= trgVal || iValue != 0) 
                     	{
                     	SetOutMotorValues(ftHandle, dev, m, 0, 0, false);
                     	zielListe[dev, m] = 0;
+                    	endListe[dev, m] = false;
                     	}
     		        }
                 }
@@ -431,7 +444,7 @@ bool overrun = false;
 	if (rc != FishFace.txOK) 
 		{
 		FOpen = false;
-		throw new FishFaceException("ControllerProblem.GetInput");
+		throw new FishFaceException("ControllerProblem.GetAnalog");
 		}
 	
 	return cValue;
@@ -515,12 +528,12 @@ bool overrun = false;
 		}
 	else 
 		{
-		if (!firstTime[(int)devId, (int)InputNr - 8]) 
+		if (!firstTime[(int)devId, (int)InputNr]) 
 			{
 			rc = SetFtCntConfig(ftHandle, (int)devId, (int)InputNr - 8, 1);
 			if (rc != FishFace.txOK) throw new FishFaceException("ControllerProblem.GetInput");
 			Sleep(FishFace.txWarten);
-			firstTime[(int)devId, (int)InputNr - 8] = true;
+			firstTime[(int)devId, (int)InputNr] = true;
 			}
 		
 		rc = GetInCounterValue(ftHandle, (int)devId, (int)InputNr - 8, ref cValue, ref overrun);
@@ -742,6 +755,7 @@ uint rc;
 
 	if (FDoEvents) System.Windows.Forms.Application.DoEvents();
 	if (!FOpen) throw new FishFaceException("KeinOpen.SetMotor");
+	endListe[(int)devId, (int)MotNr] = false;
 
 	// Left drives the plus duty and Right the minus duty. Off, or any other value, writes 0 to
 	// both.
@@ -781,7 +795,19 @@ uint rc;
 
 		Thread.Sleep(FishFace.txWarten);
 		zielListe[(int)devId, (int)MotNr] = ICount;
+		startListe[(int)devId, (int)MotNr] = ICount;
 		}
+}
+
+/// <summary>
+/// Starts the motor as StartMotor does. Driving Left, toward its end switch, the counter thread
+/// also stops it when that switch closes; GetInput configures the switch on first use.
+/// </summary>
+public void StartRobMotor(Mot MotNr, Dir Direction, int Speed, int ICount)
+{
+	StartMotor(Dev.Main, MotNr, Direction, Speed, ICount);
+	GetInput(Dev.Main, (Inp)MotNr);
+	endListe[(int)Dev.Main, (int)MotNr] = (Direction == Dir.Left);
 }
 
 public void StartTwins(Mot MotNr, Mot SlaveNr, Dir Direction, int Speed, int ICount)
@@ -872,6 +898,23 @@ int nextTarget;
 		if (FDoEvents) System.Windows.Forms.Application.DoEvents();
 		} 
 	while (!FNotHalt);
+}
+
+
+/// <summary>
+/// Waits as WaitForMotors does, then returns the motor's counter less the target of its last
+/// counted start: positive when it overran, negative when it was stopped first. Returns 0 when no
+/// counted start is pending since the last call.
+/// </summary>
+public int WaitForMotor(Mot MotorNr)
+{
+int target;
+
+	WaitForMotors(Dev.Main, MotorNr);
+	target = startListe[(int)Dev.Main, (int)MotorNr];
+	if (target == 0) return 0;
+	startListe[(int)Dev.Main, (int)MotorNr] = 0;
+	return GetCounter(Dev.Main, (Cnt)MotorNr) - target;
 }
 
 

@@ -20,10 +20,10 @@ Public Class RobRechnerSimpleVB
 
     ' Constant und Variablendefs
 
-    Const xMotor As FishFaceTX.Mot = FishFaceTX.Mot.M0
-    Const yMotor As FishFaceTX.Mot = FishFaceTX.Mot.M1
-    Const taster As FishFaceTX.Mot = FishFaceTX.Mot.M2
-    Const tEnd As FishFaceTX.Unv = FishFaceTX.Unv.T2
+    Const xMotor As FishFaceTX.Mot = FishFaceTX.Mot.M1
+    Const yMotor As FishFaceTX.Mot = FishFaceTX.Mot.M2
+    Const taster As FishFaceTX.Mot = FishFaceTX.Mot.M3
+    Const tEnd As FishFaceTX.Inp = FishFaceTX.Inp.I3
 
     Const txFull As Integer = 512
 
@@ -186,7 +186,7 @@ Public Class RobRechnerSimpleVB
                 anz += 1
                 erg(anz) = 11
 
-                cmdEnde.Text = "HALT"
+                cmdEnde.Text = "&HALT"
                 lblStatus.Text = "Kontrolle mit dem Taschenrechner"
 
                 ' Jetzt die Koordinaten abarbeiten, nur Taster anfahren
