@@ -131,7 +131,7 @@ Partial Class DreipunktunvVB
         Me.AcceptButton = Me.cmdAction
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.CancelButton = Me.cmdAction
+        Me.CancelButton = Me.cmdEnde
         Me.ClientSize = New System.Drawing.Size(418, 228)
         Me.Controls.Add(Me.lblIstwert)
         Me.Controls.Add(Me.numSollWert)

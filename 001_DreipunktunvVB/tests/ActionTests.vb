@@ -63,6 +63,15 @@ Public Class ActionTests
         Run(900, 3500)
         Assert.True(M1Switch(count))
         Assert.Equal(moved, count)
+
+        ' Between runs, Escape ends the program rather than clicking ACTION; a run that it started
+        ' would be halted by the timer.
+        Dim halt As New Timer With {.Interval = 2000}
+        AddHandler halt.Tick, Sub() form.cmdEnde.PerformClick()
+        halt.Start()
+        form.PreProcessMessage(Message.Create(form.Handle, &H100, New IntPtr(Keys.Escape), IntPtr.Zero))
+        halt.Stop()
+        Assert.False(form.Visible)
         File.Delete(inputs)
     End Sub
 

@@ -315,6 +315,11 @@ uint rc;
 
 	if (FOpen) 
 	    {
+        // This makes the counter thread leave its loop and switch the motors off. The sleep that
+        // follows covers one of its poll periods before the device is closed.
+        FNotHalt = true;
+        Thread.Sleep(FishFace.txWarten);
+
 		rc = ftxStopTransferArea(ftHandle);
 		if (rc != FishFace.txOK) 
 			throw new FishFaceException("ControllerProblem.Close");
@@ -326,11 +331,6 @@ uint rc;
 		rc = ftxCloseLib();
 		if (rc != FishFace.txOK) 
             throw new FishFaceException("ControllerProblem.Close");
-	
-        // This makes the counter thread leave its loop. The sleep that follows covers one of its
-        // poll periods before FOpen is cleared.
-        FNotHalt = true;
-        Thread.Sleep(FishFace.txWarten);
 
 		FOpen = false;
 	    }
@@ -756,6 +756,7 @@ uint rc;
 	if (FDoEvents) System.Windows.Forms.Application.DoEvents();
 	if (!FOpen) throw new FishFaceException("KeinOpen.SetMotor");
 	endListe[(int)devId, (int)MotNr] = false;
+	zielListe[(int)devId, (int)MotNr] = 0;
 
 	// Left drives the plus duty and Right the minus duty. Off, or any other value, writes 0 to
 	// both.

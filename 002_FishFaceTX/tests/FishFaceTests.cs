@@ -85,6 +85,14 @@ public class FishFaceTests : IDisposable
 		Assert.InRange(count, 60, 300);
 		Thread.Sleep(200);
 		Assert.Equal(count, ff.GetCounter(Cnt.C2));
+
+		// A move without a count disarms the earlier target: the motor runs on past it.
+		ff.StartMotor(Mot.M2, Dir.Right, 512, 300);
+		ff.SetMotor(Mot.M2, Dir.Right, 512);
+		ff.WaitForMotors(Mot.M2);
+		Thread.Sleep(500);
+		ff.SetMotor(Mot.M2, Dir.Off);
+		Assert.InRange(ff.GetCounter(Cnt.C2), 600, 1000);
 	}
 
 	[Fact]

@@ -132,7 +132,7 @@ Partial Class RobRechnerSimpleVB
         Me.AcceptButton = Me.cmdAction
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.CancelButton = Me.cmdAction
+        Me.CancelButton = Me.cmdEnde
         Me.ClientSize = New System.Drawing.Size(414, 290)
         Me.Controls.Add(Me.Label3)
         Me.Controls.Add(Me.Label2)

@@ -41,6 +41,13 @@ Public Class RobRechnerTests
         Assert.Equal("3", form.txtErgebnis.Text)
         Assert.Equal("OK, das war's", form.lblStatus.Text)
 
+        ' Escape, as the form's label says, halts a run rather than clicking Lösung again.
+        Dim escape = Message.Create(form.Handle, &H100, New IntPtr(Keys.Escape), IntPtr.Zero)
+        AddHandler ticker.Tick, Sub() form.PreProcessMessage(escape)
+        ticker.Start()
+        form.cmdAction.PerformClick()
+        Assert.True(tx.NotHalt)
+
         form.cmdEnde.PerformClick()
         Assert.False(form.Visible)
         File.Delete(inputs)
