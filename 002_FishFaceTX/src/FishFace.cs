@@ -268,7 +268,7 @@ uint rc;
 /// </summary>
 private void CounterLoop()
 {
-int curVal, trgVal;
+int trgVal;
 short cValue = 0, iValue;
 bool overrun = false;
 
@@ -877,7 +877,7 @@ public void WaitForMotors(params Mot[] MotorNrs)
 /// </summary>
 public void WaitForMotors(Dev devId, params Mot[] MotorNrs)
 {
-int nextTarget;
+int targetSum;
     
 	if (!FOpen) throw new FishFaceException("KeinOpen.WaitForMotors");
 
@@ -887,14 +887,14 @@ int nextTarget;
 		{
 		Thread.Sleep(FishFace.txWarten);
 
-		nextTarget = 0;
+		targetSum = 0;
 		for (int i = 0; i < MotorNrs.Length; i++) 
 			{
 			// Targets are positive, so the sum is zero only when every listed target is cleared.
-			nextTarget = nextTarget + zielListe[(int)devId, (int)MotorNrs[i]];
+			targetSum = targetSum + zielListe[(int)devId, (int)MotorNrs[i]];
 			}
 
-		if (nextTarget == 0) return;
+		if (targetSum == 0) return;
 
 		if (FDoEvents) System.Windows.Forms.Application.DoEvents();
 		} 
