@@ -39,7 +39,7 @@ Public Class DreipunktunvVB
 
 
         ' Lampe einschalten
-        tx.SetLamp(LichtQuelle, Dir.Left)
+        tx.SetLamp(LichtQuelle, Dir.On)
 
         ' Stabilisierung nach power-on
 

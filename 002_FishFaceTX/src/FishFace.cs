@@ -43,8 +43,7 @@ public enum Out {
 
 public enum Dir {
 	/// <summary>
-	/// On is the same value as Left, so lamps are switched on through the Left branch of the output
-	/// code.
+	/// On is the same value as Left, so Left also switches a lamp on and On drives a motor Left.
 	/// </summary>
 	Off, Left, Right, On = Left
 }
@@ -684,25 +683,24 @@ uint rc;
 
 public void SetLamp(Out LampNr, Dir OnOff)
 {
-	// Dir.On equals Left, so "on" uses 512 and every other direction uses 0.
-	SetLamp(Dev.Main, LampNr, OnOff, (OnOff == Dir.Left ? 512 : 0));
+	// On uses 512 and every other direction uses 0.
+	SetLamp(Dev.Main, LampNr, OnOff, (OnOff == Dir.On ? 512 : 0));
 }
 
 public void SetLamp(Dev devId, Out LampNr, Dir OnOff)
 {
-	SetLamp(devId, LampNr, OnOff, (OnOff == Dir.Left ? 512 : 0));
+	SetLamp(devId, LampNr, OnOff, (OnOff == Dir.On ? 512 : 0));
 }
 
 public void SetLamp(Out LampNr, int Power)
 {
-	// Any positive power is cast to Dir 1, which is Left/On; zero or negative power turns the lamp
-	// off.
-	SetLamp(Dev.Main, LampNr, (Dir)(Power > 0 ? 1 : 0), Power);
+	// Any positive power switches the lamp on; zero or negative power turns it off.
+	SetLamp(Dev.Main, LampNr, (Power > 0 ? Dir.On : Dir.Off), Power);
 }
 
 public void SetLamp(Dev devId, Out LampNr, int Power)
 {
-	SetLamp(devId, LampNr, (Dir)(Power > 0 ? 1 : 0), Power);
+	SetLamp(devId, LampNr, (Power > 0 ? Dir.On : Dir.Off), Power);
 }
 
 public void SetLamp(Dev devId, Out LampNr, Dir OnOff, int Power)
@@ -712,8 +710,8 @@ uint rc;
 	if (FDoEvents) System.Windows.Forms.Application.DoEvents();
 	if (!FOpen) throw new FishFaceException("KeinOpen.SetLamp");
 
-	// Only Left (= On) passes the power; every other direction writes 0.
-	rc = SetOutPwmValues(ftHandle, (int)devId,  (int)LampNr, (OnOff == Dir.Left ? Power : 0));
+	// Only On (= Left) passes the power; every other direction writes 0.
+	rc = SetOutPwmValues(ftHandle, (int)devId,  (int)LampNr, (OnOff == Dir.On ? Power : 0));
 	if (rc != FishFace.txOK) 
 		{
 		FOpen = false;
