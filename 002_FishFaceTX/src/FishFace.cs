@@ -19,7 +19,7 @@ public class FishFaceException : System.ApplicationException {
 public enum Inp {
 	/// <summary>
 	/// I0 is -1 and means "no input": Finish and WaitForCount skip the input check for negative
-	/// values. I1..I8 map to 0..7 and C1..C4 to 8..11, so subtracting 8 from a C value gives the
+	/// values. I1..I8 map to 0..7 and C1..C4 to 8..11, so subtracting C1 from a C value gives the
 	/// counter index 0..3.
 	/// </summary>
 	I0 = -1, I1, I2, I3, I4, I5, I6, I7, I8, C1, C2, C3, C4
@@ -502,7 +502,7 @@ bool overrun = false;
 	if (!FOpen) throw new FishFaceException("KeinOpen.GetInput");
 
 	// I1..I8 are read as digital universal inputs. C1..C4 are read from the counter with index
-	// InputNr - 8.
+	// InputNr - C1.
 	if (InputNr < Inp.C1) 
 		{
 		if (!firstTime[(int)devId, (int)InputNr]) 
@@ -529,13 +529,13 @@ bool overrun = false;
 		{
 		if (!firstTime[(int)devId, (int)InputNr]) 
 			{
-			rc = SetFtCntConfig(ftHandle, (int)devId, (int)InputNr - 8, 1);
+			rc = SetFtCntConfig(ftHandle, (int)devId, InputNr - Inp.C1, 1);
 			if (rc != FishFace.txOK) throw new FishFaceException("ControllerProblem.GetInput");
 			Sleep(FishFace.txWarten);
 			firstTime[(int)devId, (int)InputNr] = true;
 			}
 		
-		rc = GetInCounterValue(ftHandle, (int)devId, (int)InputNr - 8, ref cValue, ref overrun);
+		rc = GetInCounterValue(ftHandle, (int)devId, InputNr - Inp.C1, ref cValue, ref overrun);
 		if (rc != FishFace.txOK) 
 			{
 			FOpen = false;
