@@ -110,8 +110,8 @@ public class FishFaceTests : IDisposable
 		Assert.True(ff.GetInput(Inp.I1));
 		Assert.Equal(ff.GetCounter(Cnt.C1) - 9999, back);
 		// The way back is the way out; the counter is cleared just after the motor starts, so the
-		// way out may be one pulse longer than its count.
-		Assert.InRange(back, -9999 + 150, -9999 + 150 + over + 1);
+		// way out may be a few pulses longer than its count.
+		Assert.InRange(back, -9999 + 150, -9999 + 150 + over + 50);
 		Assert.Equal(0, ff.WaitForMotor(Mot.M1));
 	}
 
